@@ -64,7 +64,7 @@ Friend Class Form1
         'enumerate wave in devices
         Dim devCaps As WAVEINCAPS
         For x As Long = 0 To waveInGetNumDevs() - 1
-            Call waveInGetDevCaps(x, devCaps, Len(devCaps))
+            Call waveInGetDevCaps(x, devCaps, Marshal.SizeOf(devCaps))
             Dim strName As String = ""
             For y As Long = 0 To UBound(devCaps.szpName)
                 strName = strName & devCaps.szpName(y)
@@ -76,7 +76,7 @@ Friend Class Form1
         cmbMidiOutputDevice.Items.Clear()
         Dim mocp As MidiOutCaps
         For x As Long = 0 To midiOutGetNumDevs() - 1
-            Call midiOutGetDevCaps(x, mocp, Len(mocp))
+            Call midiOutGetDevCaps(x, mocp, Marshal.SizeOf(mocp))
             Dim strName As String = x & " - " & New String(System.Text.Encoding.UTF8.GetChars(mocp.name))
             cmbMidiOutputDevice.Items.Add(strName)
         Next

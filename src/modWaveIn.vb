@@ -3,7 +3,7 @@ Module modWaveIn
     Public Structure WAVEINCAPS
         Dim wMid As Short
         Dim wPid As Short
-        Dim vDriverVersion As Long
+        Dim vDriverVersion As Integer
         <MarshalAs(UnmanagedType.ByValArray, SizeConst:=32)> Dim szpName() As Char
         Dim dwFormats As Integer
         Dim wChannels As Short
