@@ -408,7 +408,7 @@ Module fmod_dsp_effect
     Public Declare Function float_to_int Lib "fmod_dsp_effect.dll" (ByVal f As Single) As Integer
 
     ''' <summary>
-    ''' The interval is given in seconds as a Double, so it can be a fraction of a millisecond.
+    ''' The interval is given in milliseconds as a Double, so it can be a fraction of a millisecond.
     ''' </summary>
     Public Declare Function midiClock_Start Lib "fmod_dsp_effect.dll" (ByVal intervalSeconds As Double, ByVal midiOutHanlde As Integer) As Integer
     Public Declare Function midiClock_Stop Lib "fmod_dsp_effect.dll" () As Integer

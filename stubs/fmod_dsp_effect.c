@@ -119,7 +119,8 @@ static void *play(void *unused)
         }
         if (effect_on[EFFECT_BPMDETECTION]) {
             aubio_tempo_do(tempo, block, beat);
-            bpm = aubio_tempo_get_bpm(tempo);
+            /* On silence the tracker keeps a default period, with no confidence: no tempo found. */
+            bpm = aubio_tempo_get_confidence(tempo) > 0 ? aubio_tempo_get_bpm(tempo) : 0;
         }
         next.tv_nsec += (long)(HOP * 1e9 / input.rate);
         if (next.tv_nsec >= 1000000000) {

@@ -11,12 +11,17 @@ Imports Project1
 Friend Module Ui
     Friend Messages As New List(Of String)
     Private ReadOnly steps As New Queue(Of KeyValuePair(Of Func(Of Boolean), Action))
+    Private deadline As Date
+    Private invoker As Control
 
     Friend Sub Run(ByVal body As Action)
         Messages.Clear()
         steps.Clear()
+        deadline = Date.Now.AddSeconds(90)
         Dim failure As ExceptionDispatchInfo = Nothing
         Dim thread As New Thread(Sub()
+                                     invoker = New Control()
+                                     invoker.CreateControl()
                                      Dim person As New System.Windows.Forms.Timer With {.Interval = 100}
                                      AddHandler person.Tick, AddressOf Act
                                      person.Start()
@@ -35,6 +40,7 @@ Friend Module Ui
         thread.Start()
         thread.Join()
         If failure IsNot Nothing Then failure.Throw()
+        Assert.True(steps.Count = 0, "a step's condition never held")
     End Sub
 
     ' Once condition holds, action is done (from within whatever modal loop is running then).
@@ -50,7 +56,15 @@ Friend Module Ui
                 window.Close()
             End If
         Next
-        If steps.Count > 0 AndAlso steps.Peek().Key.Invoke() Then steps.Dequeue().Value.Invoke()
+        If steps.Count > 0 AndAlso steps.Peek().Key.Invoke() Then
+            ' Done from the message loop, not within this tick, so that the timer goes on ticking in
+            ' the modal loops that the action opens.
+            invoker.BeginInvoke(steps.Dequeue().Value)
+        ElseIf steps.Count > 0 AndAlso Date.Now > deadline Then
+            For Each window As Form In Application.OpenForms.Cast(Of Form).ToList()
+                window.Close()
+            Next
+        End If
     End Sub
 
     ' Pumps the message loop until condition holds or the time is up; answers whether it holds.
@@ -67,9 +81,9 @@ Friend Module Ui
         Return Project1.My.MyProject.Forms.frmProtection
     End Function
 
-    ' The registration dialog's Register Later, once the dialog is open.
-    Friend Sub RegisterLater()
-        Later(Function() Dialog().Visible AndAlso Dialog().Command1.Enabled, Sub() Dialog().Command3.PerformClick())
+    ' The registration dialog's Register Later, once the dialog is open and condition holds.
+    Friend Sub RegisterLater(Optional ByVal condition As Func(Of Boolean) = Nothing)
+        Later(Function() Dialog().Visible AndAlso (condition Is Nothing OrElse condition()), Sub() Dialog().Command3.PerformClick())
     End Sub
 
     ' Starts the main window as Form1.Main does, passing the registration dialog with Register Later.
