@@ -28,7 +28,7 @@ Module RegistrationServer
         Loop Until request.ToString().Contains(vbCrLf & vbCrLf)
         Console.WriteLine(request.ToString().Split(ControlChars.Cr)(0))
 
-        Dim body As String = "<MESSAGE>Sorry, this registration is refused: the registration server did not accept the code.</MESSAGE>"
+        Dim body As String = "<MESSAGE>Sorry, this registration is refused.</MESSAGE>"
         Dim response As String = "HTTP/1.1 200 OK" & vbCrLf & "Content-Type: text/html" & vbCrLf &
             "Content-Length: " & body.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf & body
         Dim bytes() As Byte = Encoding.ASCII.GetBytes(response)
