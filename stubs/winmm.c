@@ -41,7 +41,7 @@ int waveInGetDevCapsA(unsigned int device, void *caps, unsigned int size)
     WAVEINCAPSA filled = {0};
     if (device != 0) return MMSYSERR_BADDEVICEID;
     filled.vDriverVersion = 0x0100;
-    strcpy(filled.szPname, "Stand-in Wave In");
+    strcpy(filled.szPname, "Stand-in Wave In Device");
     filled.dwFormats = 0x0800; /* WAVE_FORMAT_4S16: 44.1 kHz, stereo, 16-bit */
     filled.wChannels = 2;
     memcpy(caps, &filled, size < sizeof filled ? size : sizeof filled);

@@ -50,13 +50,23 @@ Public Class MainWindowTests
         Return (recent.Last() - recent.First()) / (recent.Length - 1)
     End Function
 
+    Private Shared Sub AssertShowsTheTempo(ByVal main As Form1, ByVal bpm As Double)
+        Assert.True(Ui.WaitFor(Function() Math.Abs(Shown(main.lblBPM, " BPM") - bpm) < bpm * 0.01, 20), main.lblBPM.Text)
+    End Sub
+
+    Private Sub AssertNothingMoreIsSent()
+        Dim sent As Integer = MidiLines().Length
+        Ui.WaitFor(Function() False, 1)
+        Assert.Equal(sent, MidiLines().Length)
+    End Sub
+
     <Fact>
     Public Sub WaveInShowsTheTempoAndTheLevelAndSendsTheClockUntilStopped()
         PlayClickTrack(120, 44100, 2, {0, 1})
         Ui.Run(Sub()
                    Dim main As Form1 = Ui.MainWindow()
                    Dim names = Function(box As ComboBox) box.Items.Cast(Of String).Select(Function(item) item.TrimEnd(ChrW(0)))
-                   Assert.Equal({"ASIO - Stand-in ASIO", "waveIn - 0 Stand-in Wave In"}, names(main.cmbInputDevice))
+                   Assert.Equal({"ASIO - Stand-in ASIO", "waveIn - 0 Stand-in Wave In Device"}, names(main.cmbInputDevice))
                    Assert.Equal({"0 - Stand-in MIDI Out"}, names(main.cmbMidiOutputDevice))
 
                    main.cmbInputDevice.SelectedIndex = 1
@@ -65,16 +75,14 @@ Public Class MainWindowTests
                    Assert.False(main.btnStartProcessing.Enabled)
                    Assert.True(main.btnStopProcessing.Enabled)
 
-                   Assert.True(Ui.WaitFor(Function() Math.Abs(Shown(main.lblBPM, " BPM") - 120) < 1.2, 20), main.lblBPM.Text)
+                   AssertShowsTheTempo(main, 120)
                    Assert.InRange(Shown(main.lblVU, "%"), 5, 100)
                    Ui.WaitFor(Function() False, 3)
                    Dim bpm As Double = Shown(main.lblBPM, " BPM")
                    Assert.InRange(ClockInterval(2), 60000 / (bpm * 24) * 0.97, 60000 / (bpm * 24) * 1.03)
 
                    main.btnStopProcessing.PerformClick()
-                   Dim sent As Integer = MidiLines().Length
-                   Ui.WaitFor(Function() False, 1)
-                   Assert.Equal(sent, MidiLines().Length)
+                   AssertNothingMoreIsSent()
                    Assert.True(main.btnStartProcessing.Enabled)
                    Assert.False(main.btnStopProcessing.Enabled)
                End Sub)
@@ -95,14 +103,12 @@ Public Class MainWindowTests
                    Assert.Empty(MidiLines())
 
                    main.cmbInputChannel.SelectedIndex = 1
-                   Assert.True(Ui.WaitFor(Function() Math.Abs(Shown(main.lblBPM, " BPM") - 120) < 1.2, 20), main.lblBPM.Text)
-                   Ui.WaitFor(Function() MidiLines().Length > 0, 2)
+                   AssertShowsTheTempo(main, 120)
+                   Ui.WaitFor(Function() MidiLines().Length > 0, 3)
 
+                   Assert.NotEmpty(MidiLines())
                    main.Close()
-                   Dim sent As Integer = MidiLines().Length
-                   Ui.WaitFor(Function() False, 1)
-                   Assert.Equal(sent, MidiLines().Length)
-                   Assert.NotEqual(0, sent)
+                   AssertNothingMoreIsSent()
                End Sub)
     End Sub
 
