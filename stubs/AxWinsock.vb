@@ -49,7 +49,7 @@ Namespace AxMSWinsockLib
 
         Public Sub Connect()
             Close()
-            Dim handleForEvents As IntPtr = Handle
+            If Not IsHandleCreated Then CreateHandle() ' BeginInvoke raises the events through it
             Dim connection As New TcpClient
             client = connection
             CtlState = sckConnecting

@@ -31,9 +31,7 @@ Friend Module Ui
                                          failure = ExceptionDispatchInfo.Capture(ex)
                                      Finally
                                          person.Stop()
-                                         For Each window As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                             window.Close()
-                                         Next
+                                         CloseAll()
                                      End Try
                                  End Sub)
         thread.SetApartmentState(ApartmentState.STA)
@@ -61,10 +59,14 @@ Friend Module Ui
             ' the modal loops that the action opens.
             invoker.BeginInvoke(steps.Dequeue().Value)
         ElseIf steps.Count > 0 AndAlso Date.Now > deadline Then
-            For Each window As Form In Application.OpenForms.Cast(Of Form).ToList()
-                window.Close()
-            Next
+            CloseAll()
         End If
+    End Sub
+
+    Private Sub CloseAll()
+        For Each window As Form In Application.OpenForms.Cast(Of Form).ToList()
+            window.Close()
+        Next
     End Sub
 
     ' Pumps the message loop until condition holds or the time is up; answers whether it holds.
