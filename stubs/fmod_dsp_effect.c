@@ -97,6 +97,13 @@ static float sample(long frame, int channel)
     return input.samples[(frame % input.frames) * input.channels + channel] / 32768.0f;
 }
 
+static void add_ms(struct timespec *time, double ms)
+{
+    double ns = time->tv_nsec + ms * 1e6;
+    time->tv_sec += (time_t)(ns / 1e9);
+    time->tv_nsec = (long)fmod(ns, 1e9);
+}
+
 static void *play(void *unused)
 {
     /* The engine's detector counts ASIO input's time at 44100 Hz; Form1 corrects it by the rate. */
@@ -122,11 +129,7 @@ static void *play(void *unused)
             /* On silence the tracker keeps a default period, with no confidence: no tempo found. */
             bpm = aubio_tempo_get_confidence(tempo) > 0 ? aubio_tempo_get_bpm(tempo) : 0;
         }
-        next.tv_nsec += (long)(HOP * 1e9 / input.rate);
-        if (next.tv_nsec >= 1000000000) {
-            next.tv_sec++;
-            next.tv_nsec -= 1000000000;
-        }
+        add_ms(&next, HOP * 1e3 / input.rate);
         clock_nanosleep(CLOCK_MONOTONIC, TIMER_ABSTIME, &next, NULL);
     }
     del_fvec(beat);
@@ -215,13 +218,6 @@ static struct {
     unsigned int message;
     double interval;
 } midi_clock = {PTHREAD_MUTEX_INITIALIZER};
-
-static void add_ms(struct timespec *time, double ms)
-{
-    double ns = time->tv_nsec + ms * 1e6;
-    time->tv_sec += (time_t)(ns / 1e9);
-    time->tv_nsec = (long)fmod(ns, 1e9);
-}
 
 static double ms_between(struct timespec from, struct timespec to)
 {
