@@ -118,6 +118,7 @@ Friend Class Form1
             ' driver name.
             Dim lngNamPtr As IntPtr = Marshal.StringToHGlobalAnsi(driverName.Substring(7))
             Dim ioRes As Integer = dsp_asio_create(lngNamPtr)
+            Marshal.FreeHGlobal(lngNamPtr)
             If ioRes <> 0 Then
                 Call MsgBox("Failed to initialize ASIO driver (Error code: " & ioRes & ")", MsgBoxStyle.Exclamation, "Failed to initialize ASIO Driver")
             Else
@@ -278,8 +279,8 @@ Friend Class Form1
         'open midi out
         midiOutDevice = cmbMidiOutputDevice.Text
         ' Items are built as "index - name", so the first two characters hold the device index; "3
-        ' - Port" gives 3, "12 - Port" gives 12. The text must be at least two characters long.
-        Dim devId As Integer = Val(midiOutDevice.Substring(0, 2))
+        ' - Port" gives 3, "12 - Port" gives 12. A shorter text gives what it holds, an empty one 0.
+        Dim devId As Integer = Val(Mid(midiOutDevice, 1, 2))
         If midiOutOpen(midiOutHandle, devId, 0, 0, 0) = 0 Then
             'start sending midi clock signal
             midiClock_Start(0.002, midiOutHandle)
@@ -321,6 +322,7 @@ Friend Class Form1
     ''' </summary>
     Private Sub cmbInputDevice_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmbInputDevice.SelectedIndexChanged
         'initialize sound engine
+        If soundEngineProcessing Then btnStopProcessing_Click(btnStopProcessing, EventArgs.Empty)
         initializeSoundEngine(cmbInputDevice.Text)
     End Sub
 End Class

@@ -149,8 +149,9 @@ Public Function DeleteSetting_Renamed(ByVal KeyRoot As Integer, ByVal keyname As
         End If
     Else
         Result = RegOpenKeyEx(KeyRoot, keyname, 0, KEY_ALL_ACCESS, ptr_Key)
-        If Result = ERROR_SUCCESS Then Result = RegDeleteKey(ptr_Key, keyname)
+        If Result = ERROR_SUCCESS Then Result = RegDeleteKey(KeyRoot, keyname)
     End If
+    Call RegCloseKey(ptr_Key)
 
     DeleteSetting_Renamed = (Result = ERROR_NONE)
 

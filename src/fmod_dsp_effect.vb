@@ -510,11 +510,10 @@ Module fmod_dsp_effect
                 Throw New OutOfMemoryException()
             End If
 
-            bytes = System.Text.Encoding.ASCII.GetBytes(s)
+            bytes = System.Text.Encoding.Unicode.GetBytes(s)
 
-            ' Only bytes.Length bytes are copied, one per character, with any non-ASCII character
-            ' turned into "?". For "abc" that fills bytes 0 to 2, and bytes 3 to 7 keep the zeros
-            ' from the LPTR allocation.
+            ' Two bytes are copied per character, UTF-16 as PtrToStringUni reads them. For "abc"
+            ' that fills bytes 0 to 5, and bytes 6 and 7 keep the zeros from the LPTR allocation.
             Marshal.Copy(bytes, 0, ptr, bytes.Length)
             Return ptr
 

@@ -117,6 +117,8 @@ Public Class MainWindowTests
         Ui.Run(Sub()
                    Dim main As Form1 = Ui.MainWindow()
                    main.initializeSoundEngine("ASIO - Missing Driver")
+                   ' With no MIDI output chosen, the first one opens and there is nothing to report.
+                   main.midiOutInitialize()
                    main.cmbMidiOutputDevice.Text = "7 - Missing Port"
                    main.midiOutInitialize()
 
