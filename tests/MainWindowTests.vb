@@ -1,7 +1,7 @@
 Imports System.Globalization
 Imports Project1
 
-' The main window's jobs (1 and 8 to 13) on click tracks that the stand-in devices play, behind the
+' The main window's work on click tracks that the stand-in devices play, behind the
 ' registration dialog (passed with Register Later).
 Public Class MainWindowTests
     Private ReadOnly folder As String = Ui.NewFolder()

@@ -1,6 +1,6 @@
 Imports Project1
 
-' The copy protection's start-up bookkeeping and registration-code rules (jobs 1, 3 and 5), through
+' The copy protection's start-up bookkeeping and registration-code rules, through
 ' RegKeys and the registry stand-in.
 Public Class ProtectionTests
     Private Const Trial As String = "Software\lanriBex\0.71"

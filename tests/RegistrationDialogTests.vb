@@ -1,7 +1,7 @@
 Imports System.Net.Sockets
 Imports Project1
 
-' The registration dialog as Protection_REGCODE opens it at the start (jobs 1, 2, 4 and 5).
+' The registration dialog as Protection_REGCODE opens it at the start.
 Public Class RegistrationDialogTests
     Private Const WebId As String = "ABCD-EFGH-IJKL-MNOP"
     Private ReadOnly registry As String = Ui.NewFolder()
