@@ -275,8 +275,7 @@ Module fmod_dsp_effect
         ''' Nothing.
         ''' </summary>
         Public Overrides Function ToString() As String
-            Dim result As String = Marshal.PtrToStringUni(szString)
-            Return result
+            Return Marshal.PtrToStringUni(szString)
         End Function
         ''' <summary>
         ''' Free leaves szString unchanged, so neither this value nor any copy of it may be used
@@ -410,9 +409,9 @@ Module fmod_dsp_effect
     ''' <summary>
     ''' The interval is given in milliseconds as a Double, so it can be a fraction of a millisecond.
     ''' </summary>
-    Public Declare Function midiClock_Start Lib "fmod_dsp_effect.dll" (ByVal intervalSeconds As Double, ByVal midiOutHanlde As Integer) As Integer
+    Public Declare Function midiClock_Start Lib "fmod_dsp_effect.dll" (ByVal intervalMilliseconds As Double, ByVal midiOutHandle As Integer) As Integer
     Public Declare Function midiClock_Stop Lib "fmod_dsp_effect.dll" () As Integer
-    Public Declare Function midiClock_SetInterval Lib "fmod_dsp_effect.dll" (ByVal intervalSeconds As Double) As Integer
+    Public Declare Function midiClock_SetInterval Lib "fmod_dsp_effect.dll" (ByVal intervalMilliseconds As Double) As Integer
     Public Declare Function midiClock_SetMessage Lib "fmod_dsp_effect.dll" (ByVal message As Integer) As Integer
 
     Public Declare Function fmAnalyser_create Lib "fmod_dsp_effect.dll" () As Integer
@@ -458,8 +457,7 @@ Module fmod_dsp_effect
         ''' to check the result.
         ''' </summary>
         Public Shared Function AllocHLocal(ByVal cb As Int32) As IntPtr
-            Dim p As IntPtr = LocalAlloc(LPTR, cb)
-            Return p
+            Return LocalAlloc(LPTR, cb)
         End Function
 
         Public Shared Sub FreeHLocal(ByVal hlocal As IntPtr)
