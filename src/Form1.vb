@@ -116,16 +116,16 @@ Friend Class Form1
             Dim x As Integer
             ' Drops the 7-character "ASIO - " prefix added in enumerateDevices, leaving the bare
             ' driver name.
-            Dim lngNamPtr As IntPtr = Marshal.StringToHGlobalAnsi(driverName.Substring(7))
-            Dim ioRes As Integer = dsp_asio_create(lngNamPtr)
-            Marshal.FreeHGlobal(lngNamPtr)
+            Dim driverNamePtr As IntPtr = Marshal.StringToHGlobalAnsi(driverName.Substring(7))
+            Dim ioRes As Integer = dsp_asio_create(driverNamePtr)
+            Marshal.FreeHGlobal(driverNamePtr)
             If ioRes <> 0 Then
                 Call MsgBox("Failed to initialize ASIO driver (Error code: " & ioRes & ")", MsgBoxStyle.Exclamation, "Failed to initialize ASIO Driver")
             Else
                 'handle input devices
                 cmbInputChannel.Items.Clear()
                 ' Channels are offered in pairs; a value of 8 yields 0/1, 2/3, 4/5, 6/7.
-                For x = 0 To dsp_asio_getASIOParameter(1) - 1 Step 2
+                For x = 0 To dsp_asio_getASIOParameter(ASIOPARAM.ASIO_INPUTCHANNELS) - 1 Step 2
                     cmbInputChannel.Items.Add(x & "/" & CStr(x + 1))
                 Next
                 cmbInputChannel.Text = soundEngineChannel
@@ -165,10 +165,10 @@ Friend Class Form1
     End Sub
 
     '******************************************* left string *************************************
-    Public Function IsLeft(ByVal str As String, ByVal str2 As String) As Boolean
-        ' Returns False when str2 is longer than str; the comparison ignores case.
-        If str2.Length > str.Length Then Exit Function
-        If str.ToLower.StartsWith(str2.ToLower) Then Return True Else Return False
+    Public Function IsLeft(ByVal str As String, ByVal prefix As String) As Boolean
+        ' Returns False when prefix is longer than str; the comparison ignores case.
+        If prefix.Length > str.Length Then Exit Function
+        If str.ToLower.StartsWith(prefix.ToLower) Then Return True Else Return False
     End Function
 
     Private Sub cmbInputChannel_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmbInputChannel.SelectedIndexChanged
@@ -235,7 +235,7 @@ Friend Class Form1
     '******************************************* update UI timer *********************************
     Private Sub Timer1_Tick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Timer1.Tick
         If soundEngineProcessing Then
-            Dim fBPM As Double = dsp_getParameter(0, enEFFECT.EFFECT_BPMDETECTION, 0, 0)
+            Dim fBPM As Double = dsp_getParameter(0, enEFFECT.EFFECT_BPMDETECTION, bpmDetectParam.BPM_FOUNDBPM, 0)
             'apply correction factor for asio 
             If IsLeft(soundEngineDriver, "ASIO") Then
                 ' The detected tempo is scaled by sampleRate/44100; at 48000 Hz a reading of 120
@@ -245,7 +245,7 @@ Friend Class Form1
 
             lblBPM.Text = Format(fBPM, "000.0") & " BPM"
             ' A reading of 65537 shows as 100%; 32768 shows as 50.0%.
-            lblVU.Text = Format(dsp_getParameter(0, enEFFECT.EFFECT_STATISTICAL, 3, 0) / 655.37, "00.0") & "%"
+            lblVU.Text = Format(dsp_getParameter(0, enEFFECT.EFFECT_STATISTICAL, enSTATISTICALPARAM.CURRENTL, 0) / 655.37, "00.0") & "%"
 
             '**************************************** update midi 
             midiOutUpdate(fBPM)
