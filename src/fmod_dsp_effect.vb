@@ -326,7 +326,7 @@ Module fmod_dsp_effect
     ''' </summary>
     Public Declare Function dsp_effect_create Lib "fmod_dsp_effect.dll" (ByVal Stream As Integer, ByVal nr As Integer, Optional ByVal Samplerate As Single = 44100.0F) As Integer
     Public Declare Function dsp_effect_destroy Lib "fmod_dsp_effect.dll" (ByVal nr As Integer) As Integer
-    Public Declare Function dsp_SetEqualizerParams Lib "fmod_dsp_effect.dll" (ByVal nr As Integer, ByVal low As Single, ByVal low_freq As Single, ByVal mid_Renamed As Single, ByVal mid_freq As Single, ByVal high As Single, ByVal high_freq As Single, ByVal EQType As Integer) As Integer
+    Public Declare Function dsp_SetEqualizerParams Lib "fmod_dsp_effect.dll" (ByVal nr As Integer, ByVal low As Single, ByVal low_freq As Single, ByVal mid As Single, ByVal mid_freq As Single, ByVal high As Single, ByVal high_freq As Single, ByVal EQType As Integer) As Integer
     Public Declare Function dsp_SetEchoParams Lib "fmod_dsp_effect.dll" (ByVal nr As Integer, ByVal Length As Integer, ByVal strength As Single, ByVal src_strength As Single, ByVal highpass_freq As Single, ByVal lowpass_freq As Single, ByVal stereo_offset As Integer, ByVal lock_buffer As Integer) As Integer
     Public Declare Function dsp_GetFFT_Data Lib "fmod_dsp_effect.dll" (ByVal nr As Integer, ByRef data As Single, ByRef Data2 As Single, ByVal time As Double, ByVal nrSamples As Integer) As Double
     Public Declare Function dsp_setmonoeffects Lib "fmod_dsp_effect.dll" (ByVal monoeffects As Integer) As Integer
@@ -391,9 +391,9 @@ Module fmod_dsp_effect
     Public Declare Sub dsp_asio_setLiveRecording Lib "fmod_dsp_effect.dll" (ByVal Channel As Integer, ByVal enabled As Integer)
     Public Declare Function getASIOCPUUsage Lib "fmod_dsp_effect.dll" () As Double
 
-    Public Declare Sub dsp_asio_initRecorder Lib "fmod_dsp_effect.dll" (ByVal Format_Renamed As Integer, ByVal Samplerate As Integer, ByVal quality As Single, Optional ByVal chan1 As Integer = -1, Optional ByVal chan2 As Integer = -1)
+    Public Declare Sub dsp_asio_initRecorder Lib "fmod_dsp_effect.dll" (ByVal format As Integer, ByVal Samplerate As Integer, ByVal quality As Single, Optional ByVal chan1 As Integer = -1, Optional ByVal chan2 As Integer = -1)
     Public Declare Sub dsp_asio_closeRecorder Lib "fmod_dsp_effect.dll" ()
-    Public Declare Sub dsp_asio_initShouter Lib "fmod_dsp_effect.dll" (ByVal Format_Renamed As Integer, ByVal Samplerate As Integer, ByVal Hwnd As Single)
+    Public Declare Sub dsp_asio_initShouter Lib "fmod_dsp_effect.dll" (ByVal format As Integer, ByVal Samplerate As Integer, ByVal Hwnd As Single)
     Public Declare Sub dsp_asio_closeShouter Lib "fmod_dsp_effect.dll" ()
     Public Declare Sub setMonoRecording Lib "fmod_dsp_effect.dll" (ByVal doMonoRecording As Integer)
     '         FINALSCRATCH
